@@ -3,7 +3,7 @@ Imports System.IO
 
 Public Class Form1
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Shown
 
         ' Used when the argument count is wrong, so that error is still written to this file in
         ' the working directory.
@@ -15,7 +15,7 @@ Public Class Form1
         Dim sNumControl As String = ""
 
 
-        ' Shown before the work starts so status messages are visible while Load is still running.
+        ' The work runs once the window is shown, so each status message is seen while it works.
         Me.Show()
 
 
@@ -248,7 +248,7 @@ Public Class Form1
     Public Sub MensajeEstatus(ByVal sMensaje As String)
 
         TextBox1.Text = sMensaje
-        ' Lets the text box repaint, because the message loop is blocked during Load.
+        ' Lets the text box repaint, because the message loop is blocked while the work runs.
         Application.DoEvents()
 
     End Sub

@@ -84,6 +84,39 @@ Public Class CargaDeLlavesTests
         Assert.Equal({"SER1"}, File.ReadAllLines(Ruta("pad")))
     End Sub
 
+    ' The input file is a pipe, so the run waits on it, window up, until the input is written: once
+    ' the window is seen, or after 20 s.
+    <Fact>
+    Public Sub LaVentanaSeVeMientrasTrabaja()
+        Dim sEntrada As String = Entrada("vx810")
+        Dim sLineas As String = File.ReadAllText(sEntrada)
+        File.Delete(sEntrada)
+        Process.Start("mkfifo", """" & sEntrada & """").WaitForExit()
+        Dim oVista As Task(Of Boolean) = Task.Run(Function()
+                                                      Dim bVista As Boolean = False
+                                                      Dim oReloj As Stopwatch = Stopwatch.StartNew()
+                                                      Do Until bVista OrElse oReloj.Elapsed.TotalSeconds > 20
+                                                          Threading.Thread.Sleep(200)
+                                                          bVista = VentanaVisible()
+                                                      Loop
+                                                      File.WriteAllText(sEntrada, sLineas)
+                                                      Return bVista
+                                                  End Function)
+
+        Assert.Matches("^OK\|SER1C", Ejecuta(Ruta("out.txt"), sEntrada, Ruta("out.txt")))
+        Assert.True(oVista.Wait(30000) AndAlso oVista.Result, "the window was not shown while it worked")
+    End Sub
+
+    Private Function VentanaVisible() As Boolean
+        Dim oInicio As New ProcessStartInfo("xwininfo", "-name ""Carga de llaves""") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using oProceso As Process = Process.Start(oInicio)
+            Dim sSalida As String = oProceso.StandardOutput.ReadToEnd()
+            oProceso.WaitForExit()
+            Return sSalida.Contains("IsViewable")
+        End Using
+    End Function
+
     <Fact>
     Public Sub LaVentanaMuestraLaImagen()
         Using oForma As New pvt020101m.Form1()
