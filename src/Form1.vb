@@ -3,7 +3,8 @@ Imports System.IO
 
 Public Class Form1
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Shown
+    ' Runs once the window is shown, so each status message is seen while it works.
+    Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
 
         ' Used when the argument count is wrong, so that error is still written to this file in
         ' the working directory.
@@ -13,10 +14,6 @@ Public Class Form1
         Dim tConexion As New Hashtable
         Dim sPPType As String = ""
         Dim sNumControl As String = ""
-
-
-        ' The work runs once the window is shown, so each status message is seen while it works.
-        Me.Show()
 
 
         ' Index 0 is the executable path, so 3 means exactly two arguments: the input path, then
