@@ -193,12 +193,11 @@ Public Class Form1
 
         Dim sFilecontent As String = ""
         Dim aFileLines() As String
-        Dim ex As Exception
         Dim aValor() As String
 
         Try
             sFilecontent = My.Computer.FileSystem.ReadAllText(sRutaEntrada)
-        Catch ex
+        Catch ex As Exception
             sError &= "E0031 No se puede leer archivo de entrada: " & sRutaEntrada & " . " & ex.Message & " / "
             Return False
         End Try
